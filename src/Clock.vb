@@ -370,23 +370,21 @@ Public Class Clock
             Return UpdateTimer.Interval
         End Get
         Set(ByVal value As Integer)
-            If value > 100 OrElse value < 1 Then
-                If Math.IEEERemainder(100, value) <> 0 Then
-                    Dim sb As New StringBuilder
-                    sb.AppendLine("The value should be in the range 1 to 100 and must divide 100 without a remainder.")
-                    sb.AppendLine("Example:")
-                    sb.AppendLine("1")
-                    sb.AppendLine("2")
-                    sb.AppendLine("4")
-                    sb.AppendLine("5")
-                    sb.AppendLine("10")
-                    sb.AppendLine("20")
-                    sb.AppendLine("25")
-                    sb.AppendLine("50")
-                    sb.AppendLine("100")
-                    Throw New _
-                        ArgumentOutOfRangeException("updateFrequency", value, sb.ToString)
-                End If
+            If value > 100 OrElse value < 1 OrElse 100 Mod value <> 0 Then
+                Dim sb As New StringBuilder
+                sb.AppendLine("The value should be in the range 1 to 100 and must divide 100 without a remainder.")
+                sb.AppendLine("Example:")
+                sb.AppendLine("1")
+                sb.AppendLine("2")
+                sb.AppendLine("4")
+                sb.AppendLine("5")
+                sb.AppendLine("10")
+                sb.AppendLine("20")
+                sb.AppendLine("25")
+                sb.AppendLine("50")
+                sb.AppendLine("100")
+                Throw New _
+                    ArgumentOutOfRangeException("updateFrequency", value, sb.ToString)
             End If
             UpdateTimer.Interval = value
             Me.OnUpdateFrequencyChanged(New EventArgs)
@@ -507,14 +505,14 @@ Public Class Clock
         ' A VB Static local in an instance method is kept per instance. The initial -1 makes the
         ' first call always raise TimeChanged.
         Static lastTick As Integer = -1
-        If _secondHand.Motion = Hand.MotionType.Discrete Then
+        If _secondHand.Motion = HandMotion.Step Then
             _secondHand.Value = _dateTime.Second
         Else
             ' Continuous motion adds the fraction of a second. Example: 12 s and 500 ms gives
             ' 12.5.
             _secondHand.Value = _dateTime.Second + (_dateTime.Millisecond / 1000)
         End If
-        If Me.MinuteHand.Motion = Hand.MotionType.Discrete Then
+        If Me.MinuteHand.Motion = HandMotion.Step Then
             _minuteHand.Value = _dateTime.Minute
         Else
             ' Example: 30 min 45 s gives 30.75. Only whole seconds count, so the minute hand still
