@@ -119,8 +119,7 @@ Public Class ClockTests
             AddHandler clock.FramePainting, Sub() raised.Add("FramePainting")
             AddHandler clock.FramePainted, Sub() raised.Add("FramePainted")
             Using bmp As Bitmap = PaintClock(clock)
-                Dim hand As Hand = clock.HourHand
-                Dim p As PointF = Clock.GetPoint(hand.PivotalPoint, (90 - hand.Angle) * Math.PI / 180, hand.PrimeLength / 2)
+                Dim p As PointF = Along(clock.HourHand, clock.HourHand.PrimeLength / 2)
                 Assert.True(IsRed(bmp.GetPixel(CInt(p.X), CInt(p.Y))))
             End Using
             Assert.Equal({"BackgroundPaint", "SmallMarkersPainted", "BigMarkersPainted", "SymbolsPainted", "FramePainting", "FramePainted"}, raised)
@@ -147,9 +146,5 @@ Public Class ClockTests
         clock.FindForm.Dispose()
         Assert.Equal(elements.Select(Function(e) e.Name), disposed)
     End Sub
-
-    Private Shared Function IsRed(ByVal c As Color) As Boolean
-        Return c.R > 150 AndAlso c.G < 120 AndAlso c.B < 120
-    End Function
 
 End Class

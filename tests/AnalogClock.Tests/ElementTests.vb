@@ -8,11 +8,6 @@ Public Class ElementTests
         Assert.Equal(expected.Y, actual.Y, 2)
     End Sub
 
-    ' The point at distance from the pivot in the direction of a hand's angle (clockwise from 12).
-    Private Shared Function Along(ByVal hand As Hand, ByVal distance As Single) As PointF
-        Return Clock.GetPoint(hand.PivotalPoint, (90 - hand.Angle) * Math.PI / 180, distance)
-    End Function
-
     <Fact>
     Public Sub HandsTakeTheirShapeAndMotion()
         Dim clock As Clock = ShowClock()
@@ -140,8 +135,7 @@ Public Class ElementTests
         Dim area As Rectangle = Rectangle.Empty
         For x As Integer = at.X - 15 To at.X + 15
             For y As Integer = at.Y - 15 To at.Y + 15
-                Dim c As Color = bmp.GetPixel(x, y)
-                If c.R > 150 AndAlso c.G < 120 AndAlso c.B < 120 Then
+                If IsRed(bmp.GetPixel(x, y)) Then
                     Dim pixel As New Rectangle(x, y, 1, 1)
                     area = If(area.IsEmpty, pixel, Rectangle.Union(area, pixel))
                 End If

@@ -21,4 +21,13 @@ Friend Module Host
         Return bmp
     End Function
 
+    Function IsRed(ByVal c As Color) As Boolean
+        Return c.R > 150 AndAlso c.G < 120 AndAlso c.B < 120
+    End Function
+
+    ' The point at a distance from the pivot in the direction of a hand's angle (clockwise from 12).
+    Function Along(ByVal hand As Hand, ByVal distance As Single) As PointF
+        Return Clock.GetPoint(hand.PivotalPoint, (90 - hand.Angle) * Math.PI / 180, distance)
+    End Function
+
 End Module
