@@ -50,7 +50,7 @@ Imports System.ComponentModel
             End If
             If _smoothMode = value Then Return
             _smoothMode = value
-            OnPropertyChanged(New PropertyChangedEventArgs("SmoothingMode"))
+            OnPropertyChanged(New PropertyChangedEventArgs("SmoothMode"))
         End Set
     End Property
 

@@ -17,7 +17,9 @@ Partial Class Clock
                     Me._secondHand.Dispose()
                     Me._centerPoint.Dispose()
 
+                    ' A clock that was never shown holds no markers or symbols yet.
                     For Each m As Marker In _smallMarkers
+                        If m Is Nothing Then Continue For
                         RemoveHandler m.PropertyChanged, AddressOf Element_PropertyChanged
                         RemoveHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
                         RemoveHandler m.ElementPainting, AddressOf Me.SmallMarkers_ElementPainting
@@ -25,6 +27,7 @@ Partial Class Clock
                         m.Dispose()
                     Next
                     For Each m As Marker In _bigMarkers
+                        If m Is Nothing Then Continue For
                         RemoveHandler m.PropertyChanged, AddressOf Element_PropertyChanged
                         RemoveHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
                         RemoveHandler m.ElementPainting, AddressOf Me.BigMarkers_ElementPainting
@@ -32,6 +35,7 @@ Partial Class Clock
                         m.Dispose()
                     Next
                     For Each m As Symbol In _symbols
+                        If m Is Nothing Then Continue For
                         RemoveHandler m.PropertyChanged, AddressOf Element_PropertyChanged
                         RemoveHandler m.CustomSymbolPainting, AddressOf Me.Symbols_ElementCustomPainting
                         RemoveHandler m.ElementPainting, AddressOf Me.Symbols_ElementPainting

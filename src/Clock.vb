@@ -248,12 +248,9 @@ Public Class Clock
             ' InitalizeBigMarkers throw.
             If value.Length <> 12 Then Throw New _
                 ArgumentOutOfRangeException("bigMarkers", value, "The clock must have 12 big-markers!")
-            ' Only element 0 is compared, by reference. If the new array starts with the same
-            ' object, none of its elements are subscribed.
-            If Not _bigMarkersInitalized OrElse _bigMarkers(0) IsNot value(0) Then
-                InitalizeBigMarkers(value)
-                _bigMarkersInitalized = True
-            End If
+            ' Every element is subscribed, so a marker put into the array in place is taken up too.
+            InitalizeBigMarkers(value)
+            _bigMarkersInitalized = True
             _bigMarkers = value
             ' Invalidate the clock's image:
             MyBase.Invalidate(False)
@@ -274,12 +271,9 @@ Public Class Clock
             If value.Length <> 60 Then _
                 Throw New _
                     ArgumentOutOfRangeException("smallMarkers", value, "The clock must have 60 small-markers!")
-            ' Same rule as BigMarkers: only element 0 decides whether the new elements get
-            ' subscribed and have their base path updated.
-            If Not _smallMarkersInitalized OrElse _smallMarkers(0) IsNot value(0) Then
-                InitalizeSmallMarkers(value)
-                _smallMarkersInitalized = True
-            End If
+            ' Same rule as BigMarkers: every element is subscribed and has its base path updated.
+            InitalizeSmallMarkers(value)
+            _smallMarkersInitalized = True
             _smallMarkers = value
             ' Invalidate the clock's image:
             MyBase.Invalidate(False)
@@ -302,10 +296,8 @@ Public Class Clock
                     ArgumentOutOfRangeException("symbols", value, "The clock must have 12 symbols!")
             ' Unlike the marker setters, no UpdateBasePath call is made for symbols, either here
             ' or in Clock_Load.
-            If Not _symbolsInitalized OrElse _symbols(0) IsNot value(0) Then
-                InitalizeSymbols(value)
-                _symbolsInitalized = True
-            End If
+            InitalizeSymbols(value)
+            _symbolsInitalized = True
             _symbols = value
             MyBase.Invalidate(False)
         End Set
@@ -567,12 +559,16 @@ Public Class Clock
 #Region " Initalize "
 
     ''' <summary>
-    ''' Does not remove handlers from an array that was subscribed earlier. Only the Dispose path
-    ''' removes them.
+    ''' Each element's handlers are removed before they are added, so an element is subscribed once.
+    ''' Elements of an earlier array keep theirs; only the Dispose path removes them.
     ''' </summary>
     Private Sub InitalizeBigMarkers(ByVal markerArray As Marker())
         ' Subscribe to the marker's events:
         For Each m As Marker In markerArray
+            RemoveHandler m.PropertyChanged, AddressOf Element_PropertyChanged
+            RemoveHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
+            RemoveHandler m.ElementPainting, AddressOf Me.BigMarkers_ElementPainting
+            RemoveHandler m.ElementPainted, AddressOf Me.BigMarkers_ElementPainted
             AddHandler m.PropertyChanged, AddressOf Element_PropertyChanged
             AddHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
             AddHandler m.ElementPainting, AddressOf Me.BigMarkers_ElementPainting
@@ -584,6 +580,10 @@ Public Class Clock
     Private Sub InitalizeSmallMarkers(ByVal markerArray As Marker())
         ' Subscribe to the marker's events:
         For Each m As Marker In markerArray
+            RemoveHandler m.PropertyChanged, AddressOf Element_PropertyChanged
+            RemoveHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
+            RemoveHandler m.ElementPainting, AddressOf Me.SmallMarkers_ElementPainting
+            RemoveHandler m.ElementPainted, AddressOf Me.SmallMarkers_ElementPainted
             AddHandler m.PropertyChanged, AddressOf Element_PropertyChanged
             AddHandler m.CustomElementRequest, AddressOf Elements_CustomElementRequest
             AddHandler m.ElementPainting, AddressOf Me.SmallMarkers_ElementPainting
@@ -595,6 +595,10 @@ Public Class Clock
     Private Sub InitalizeSymbols(ByVal symbolArray As Symbol())
         ' Subscribe to the symbol's events:
         For Each s As Symbol In symbolArray
+            RemoveHandler s.PropertyChanged, AddressOf Element_PropertyChanged
+            RemoveHandler s.CustomSymbolPainting, AddressOf Symbols_ElementCustomPainting
+            RemoveHandler s.ElementPainting, AddressOf Me.Symbols_ElementPainting
+            RemoveHandler s.ElementPainted, AddressOf Me.Symbols_ElementPainted
             AddHandler s.PropertyChanged, AddressOf Element_PropertyChanged
             AddHandler s.CustomSymbolPainting, AddressOf Symbols_ElementCustomPainting
             AddHandler s.ElementPainting, AddressOf Me.Symbols_ElementPainting

@@ -60,7 +60,7 @@ Public MustInherit Class Element
             ' Events are raised only on a real change, so handlers can rebuild geometry without
             ' looping on equal assignments.
             If _clockRadius <> clockRadius Then
-                If Radius < 0 Then
+                If clockRadius < 0 Then
                     Throw New ArgumentOutOfRangeException("clockRadius", clockRadius, "The clock's radius must be a positive number.")
                 End If
                 _clockRadius = clockRadius
@@ -181,10 +181,9 @@ Public MustInherit Class Element
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not disposedValue Then
             If disposing Then
-                ' Calls the tag's public Dispose method through reflection, only when the tag's
-                ' runtime type implements IDisposable.
-                If _tag Is Nothing = False AndAlso _tag.GetType.GetInterface("IDisposable") Is Nothing = False Then
-                    _tag.GetType.GetMethod("Dispose").Invoke(_tag, Nothing)
+                ' Disposes the tag through IDisposable, only when the tag's runtime type implements it.
+                If TypeOf _tag Is IDisposable Then
+                    DirectCast(_tag, IDisposable).Dispose()
                 End If
             End If
         End If

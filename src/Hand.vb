@@ -73,7 +73,7 @@ Public Class Hand
             End If
             If _smoothMode <> smoothMode Then
                 _smoothMode = smoothMode
-                OnPropertyChanged(New PropertyChangedEventArgs("SmoothingMode"))
+                OnPropertyChanged(New PropertyChangedEventArgs("SmoothMode"))
             End If
         End Set
     End Property

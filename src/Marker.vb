@@ -82,7 +82,7 @@ Public Class Marker
                 _smoothMode = value
 
                 ' Update the graphic output
-                OnPropertyChanged(New PropertyChangedEventArgs("SmoothingMode"))
+                OnPropertyChanged(New PropertyChangedEventArgs("SmoothMode"))
             End If
         End Set
     End Property

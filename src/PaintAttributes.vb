@@ -66,8 +66,8 @@ Imports System.Reflection
 
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         ' Only the exact PaintAttributes type can compare equal. A subclass instance never
-        ' equals a base instance.
-        If obj.GetType Is GetType(PaintAttributes) Then
+        ' equals a base instance, and Nothing equals no instance.
+        If obj IsNot Nothing AndAlso obj.GetType Is GetType(PaintAttributes) Then
             Dim instance As PaintAttributes = DirectCast(obj, PaintAttributes)
             Return instance.PaintObject = _paintObject And instance.PenWidth = _penWidth
         End If
@@ -106,9 +106,9 @@ End Class  ' PaintAttributes
             Throw New ArgumentNullException("destinationType")
         End If
 
-        ' Only the exact PaintAttributes type is handled here. Other values fall through to
-        ' the base converter.
-        If value.GetType Is GetType(PaintAttributes) Then
+        ' Only the exact PaintAttributes type is handled here. Other values and Nothing fall
+        ' through to the base converter.
+        If value IsNot Nothing AndAlso value.GetType Is GetType(PaintAttributes) Then
             Dim attributes As PaintAttributes = DirectCast(value, PaintAttributes)
             If destinationType Is GetType(String) Then
                 Dim paintObjectConverter As TypeConverter

@@ -143,8 +143,22 @@ Public Class ClockTests
             AddHandler tag.Disposed, Sub() disposed.Add(element.Name)
             element.Tag = tag
         Next
+        Dim explicitTag As New ExplicitlyDisposable
+        clock.SecondHand.Tag = explicitTag
         clock.FindForm.Dispose()
         Assert.Equal(elements.Select(Function(e) e.Name), disposed)
+        Assert.True(explicitTag.Disposed)
+        ' A clock that was never shown has no markers or symbols yet.
+        Dim hidden As New Clock
+        hidden.Dispose()
     End Sub
+
+    Private Class ExplicitlyDisposable
+        Implements IDisposable
+        Public Disposed As Boolean
+        Private Sub Dispose() Implements IDisposable.Dispose
+            Disposed = True
+        End Sub
+    End Class
 
 End Class

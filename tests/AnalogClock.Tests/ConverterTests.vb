@@ -35,6 +35,8 @@ Public Class ConverterTests
         Assert.Equal("(Pen, 2)", converter.ConvertTo(Nothing, Invariant, pen, GetType(String)))
         Dim descriptor As InstanceDescriptor = CType(converter.ConvertTo(pen, GetType(InstanceDescriptor)), InstanceDescriptor)
         Assert.Equal(pen, descriptor.Invoke())
+        Assert.False(pen.Equals(Nothing))
+        Assert.Equal("", converter.ConvertTo(Nothing, Invariant, Nothing, GetType(String)))
     End Sub
 
     <Fact>

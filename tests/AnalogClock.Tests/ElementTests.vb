@@ -90,6 +90,12 @@ Public Class ElementTests
             AddHandler clock.ElementPropertyChanged, Sub(sender, e) changed.Add(sender)
             markers(4).Color = Color.Red
             Assert.Equal({markers(4)}, changed)
+            ' A marker put into the array that the getter returns is subscribed once it is assigned back.
+            clock.BigMarkers(7) = New Marker("Marker7", clock.Radius, 1, 60, Color.Blue, 1, 0.1)
+            clock.BigMarkers = clock.BigMarkers
+            clock.BigMarkers(7).Color = Color.Red
+            markers(4).Color = Color.Green
+            Assert.Equal({markers(4), clock.BigMarkers(7), markers(4)}, changed)
 
             Assert.Throws(Of ArgumentOutOfRangeException)(Sub() clock.BigMarkers = New Marker(10) {})
             Assert.Throws(Of ArgumentOutOfRangeException)(Sub() markers(4).RelativeLength = 1.5F)
