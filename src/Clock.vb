@@ -706,7 +706,7 @@ Public Class Clock
     ''' <summary>
     ''' Disabling the control stops the timer, and enabling it starts the timer again.
     ''' </summary>
-    Private Sub Clock1_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.EnabledChanged
+    Private Sub Clock_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.EnabledChanged
         Me.Running = Me.Enabled
     End Sub
 
