@@ -212,7 +212,7 @@ Imports System.ComponentModel
         RaiseEvent CustomElementRequest(Me, e)
     End Sub
 
-#Region "Update - PrivateIProvider"
+#Region "Shapes"
 
     Private Sub ToRegular()
         _basePath.Reset()
@@ -301,7 +301,7 @@ Imports System.ComponentModel
         _basePath.CloseAllFigures()
     End Sub
 
-#End Region  'Update - PrivateIProvider
+#End Region  'Shapes
 
 #End Region  'Methods
 
