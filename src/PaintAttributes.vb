@@ -33,7 +33,7 @@ Imports System.Reflection
         End Set
     End Property
 
-    <NotifyParentProperty(True), Description("Indicates the paint pen's width for the element."), DefaultValue(CSng(1.0!))> Public Property PenWidth() As Single
+    <NotifyParentProperty(True), Description("Indicates the paint pen's width for the element."), DefaultValue(1.0!)> Public Property PenWidth() As Single
         Get
             Return _penWidth
         End Get
